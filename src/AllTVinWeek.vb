@@ -129,6 +129,24 @@ Public Class AllTVinWeek
         Return p
     End Function
 
+    ''' <summary>
+    ''' The programmes of a channel for one day, in stored order, with the start moved by sdvig
+    ''' hours. With fact False a programme belongs to the listing day it was printed under; with
+    ''' fact True to the date of its shifted start, so one after midnight moves to the next day.
+    ''' </summary>
+    Public Function FindByDate(ByVal data As Date, ByVal chenelname As String, ByVal sdvig As Integer, ByVal fact As Boolean) As List(Of FindProgrammListType)
+        Dim ssb As New List(Of FindProgrammListType)
+        For Each pr As OneProgramm In GetProgListInChenel(chenelname)
+            Dim fp As New FindProgrammListType
+            fp.Data = pr.FData.Add(TimeValue(pr.Time).TimeOfDay).AddHours(sdvig)
+            fp.Text = pr.Text
+            fp.ChenelName = chenelname
+            fp.IsAnos = IsAnosInProgramm(chenelname, pr.Data, pr.Time)
+            If (fact And fp.Data.Date = data.Date) Or (Not fact And pr.Data = data) Then ssb.Add(fp)
+        Next
+        Return ssb
+    End Function
+
     Public Structure ChenelAndSdvigListType
         Public ChenelName As String
         Public Sdvig As Integer

@@ -63,6 +63,11 @@ Partial Public Class UpDownControl
         End Set
     End Property
 
+    ''' <summary>
+    ''' Set from XAML; nothing reads it.
+    ''' </summary>
+    Public Property ValidateValue As String
+
     Public Property MinValue() As Integer
         Get
             Return minval

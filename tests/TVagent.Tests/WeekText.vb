@@ -1,0 +1,27 @@
+''' <summary>
+''' Week texts in the layout that the schedule server sends: each day's name on a line of its
+''' own after a line break, then "hh:mm Title" lines, CR LF between lines.
+''' </summary>
+Friend Module WeekText
+    Public ReadOnly Monday As Date = New Date(2026, 12, 14)
+    Private ReadOnly DayNames() As String = {"Понедельник", "Вторник", "Среда", "Четверг", "Пятница", "Суббота", "Воскресенье"}
+
+    Public Function Build(ParamArray lines() As String) As String
+        Dim text As String = "Программа"
+        For Each day As String In DayNames
+            text &= vbCrLf & day
+            For Each ln As String In lines
+                text &= vbCrLf & ln
+            Next
+        Next
+        Return text & vbCrLf
+    End Function
+
+    Public Function Programmes() As String
+        Return Build("06:00 Новости", "10:00, 12:00 Сериал", "20:00 Фильм от 12:00", "01:30 Ночной эфир")
+    End Function
+
+    Public Function Announcements() As String
+        Return Build("06:00 Новости", "Главное за сутки", "20:00 Фильм", "Премьера недели")
+    End Function
+End Module

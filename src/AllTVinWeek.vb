@@ -89,7 +89,7 @@ Public Class AllTVinWeek
     ''' </summary>
     Public Function IsAnons(ByVal ChenelName As String) As Boolean
         Dim b As Boolean = False
-        If AllChenel IsNot Nothing Then
+        If AllAnons IsNot Nothing Then
             For Each anon In AllAnons
                 If anon.Name = "Анонсы " & ChenelName Then b = True
             Next

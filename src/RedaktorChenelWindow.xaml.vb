@@ -121,8 +121,8 @@ Public Class RedaktorChenelWindow
     End Sub
 
     Private Sub KillSaveBtn_Click(sender As System.Object, e As System.Windows.RoutedEventArgs)
-        ' Counts hidden items; if every item is hidden, the user is offered deletion of the whole
-        ' week.
+        ' Counts hidden items; if every item is hidden, the whole week is deleted: at once with
+        ' AutoKillNedeli checked, else after the user agrees.
         Dim itemcoll As Integer = 0
         For itemindex As Integer = 0 To SelectChenelList.Items.Count - 1
             If (DirectCast((SelectChenelList.Items.Item(itemindex)), ListBoxItem).Visibility = Windows.Visibility.Collapsed) Then itemcoll = itemcoll + 1
@@ -157,7 +157,7 @@ Public Class RedaktorChenelWindow
             End If
 
         Else
-            If (MsgBox("Вы удалили все телеканалы из списка. Вы уверены, что хотите удалить неделю целиком?", MsgBoxStyle.YesNo + MsgBoxStyle.Question, "Внимание!") = MsgBoxResult.Yes) Then
+            If (AutoKillNedeli.IsChecked OrElse MsgBox("Вы удалили все телеканалы из списка. Вы уверены, что хотите удалить неделю целиком?", MsgBoxStyle.YesNo + MsgBoxStyle.Question, "Внимание!") = MsgBoxResult.Yes) Then
                 My.Application.CurWeek = Nothing
                 IO.File.Delete(nedeli.Item(NedeliListBox.SelectedIndex))
             End If

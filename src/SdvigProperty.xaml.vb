@@ -52,7 +52,7 @@ Public Class SdvigProperty
         Close()
     End Sub
 
-    Private Sub UpDownRuchSdvig_ChengeValue(value As String, isup As Boolean)
+    Private Sub UpDownRuchSdvig_ChengeValue(value As String, isup As Boolean) Handles UpDownRuchSdvig.ChengeValue
         RuchSdvig.IsChecked = True
     End Sub
 End Class

@@ -10,12 +10,17 @@ Public Class AllTVinWeekTests
     End Function
 
     <Fact>
-    Public Sub IsLoadKnowsChannelsAndAnnouncementLists()
+    Public Sub IsLoadAndIsAnonsFindNamesAndTakeAMissingListAsEmpty()
         Dim w As AllTVinWeek = Week()
         Assert.True(w.IsLoad("Первый"))
         Assert.True(w.IsLoad("Анонсы Первый"))
         Assert.False(w.IsLoad("Второй"))
         Assert.False(New AllTVinWeek().IsLoad("Первый"))
+        Assert.True(w.IsAnons("Первый"))
+        Assert.False(w.IsAnons("Второй"))
+        ' A week downloaded without announcements has channels and no announcement list.
+        w.AllAnons = Nothing
+        Assert.False(w.IsAnons("Первый"))
     End Sub
 
     <Fact>

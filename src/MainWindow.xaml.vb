@@ -16,37 +16,36 @@ Class MainWindow
     End Sub
 
 #Region "Menu"
-    Private Sub LoadChenelMenu_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
-        Dim w As New LoadChenelWindow
+    ''' <summary>
+    ''' Opens a dialog centred on this window. After the ones that change weeks or shifts, the
+    ''' weeks and the shown programmes are read again.
+    ''' </summary>
+    Private Sub OpenOwned(ByVal w As Window)
         w.Owner = Me
         w.ShowDialog()
+    End Sub
+
+    Private Sub LoadChenelMenu_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
+        OpenOwned(New LoadChenelWindow)
         LoadNedeli()
     End Sub
 
     Private Sub RedaktorChenelMenu_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
-        Dim w As New RedaktorChenelWindow
-        w.Owner = Me
-        w.ShowDialog()
+        OpenOwned(New RedaktorChenelWindow)
         LoadNedeli()
     End Sub
 
     Private Sub PrintMenu_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
-        Dim w As New PrintWindow
-        w.Owner = Me
-        w.ShowDialog()
+        OpenOwned(New PrintWindow)
     End Sub
 
     Private Sub SdvigMenu_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
-        Dim w As New SdvigProperty
-        w.Owner = Me
-        w.ShowDialog()
+        OpenOwned(New SdvigProperty)
         LoadNedeli()
     End Sub
 
     Private Sub AboutMenu_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
-        Dim w As New AboutWindow
-        w.Owner = Me
-        w.ShowDialog()
+        OpenOwned(New AboutWindow)
     End Sub
 #End Region
 

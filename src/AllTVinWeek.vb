@@ -139,10 +139,13 @@ Public Class AllTVinWeek
         For Each pr As OneProgramm In GetProgListInChenel(chenelname)
             Dim fp As New FindProgrammListType
             fp.Data = pr.FData.Add(TimeValue(pr.Time).TimeOfDay).AddHours(sdvig)
-            fp.Text = pr.Text
-            fp.ChenelName = chenelname
-            fp.IsAnos = IsAnosInProgramm(chenelname, pr.Data, pr.Time)
-            If (fact And fp.Data.Date = data.Date) Or (Not fact And pr.Data = data) Then ssb.Add(fp)
+            ' Only the programmes of the day look up their announcement.
+            If (fact And fp.Data.Date = data.Date) Or (Not fact And pr.Data = data) Then
+                fp.Text = pr.Text
+                fp.ChenelName = chenelname
+                fp.IsAnos = IsAnosInProgramm(chenelname, pr.Data, pr.Time)
+                ssb.Add(fp)
+            End If
         Next
         Return ssb
     End Function

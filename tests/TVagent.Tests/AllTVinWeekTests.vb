@@ -1,14 +1,6 @@
 Imports Xunit
 
 Public Class AllTVinWeekTests
-    Private Shared Function Week() As AllTVinWeek
-        Dim w As New AllTVinWeek
-        w.PonedelnicDay = Monday
-        w.AllChenel = New List(Of AllTVinWeek.OneChenel) From {New AllTVinWeek.OneChenel("Первый", OtherFunc.GetProgrammList(Programmes(), Monday))}
-        w.AllAnons = New List(Of AllTVinWeek.OneChenelAnons) From {New AllTVinWeek.OneChenelAnons("Анонсы Первый", OtherFunc.GetAnonsList(Announcements(), Monday))}
-        Return w
-    End Function
-
     <Fact>
     Public Sub IsLoadAndIsAnonsFindNamesAndTakeAMissingListAsEmpty()
         Dim w As AllTVinWeek = Week()

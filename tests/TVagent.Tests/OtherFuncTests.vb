@@ -3,13 +3,9 @@ Imports Xunit
 Public Class OtherFuncTests
     <Fact>
     Public Sub DownloadedWeekIsSavedOpenedAndShownByDay()
-        Dim week As New AllTVinWeek
-        week.PonedelnicDay = Monday
-        week.AllChenel = New List(Of AllTVinWeek.OneChenel) From {New AllTVinWeek.OneChenel("Первый", OtherFunc.GetProgrammList(Programmes(), Monday))}
-        week.AllAnons = New List(Of AllTVinWeek.OneChenelAnons) From {New AllTVinWeek.OneChenelAnons("Анонсы Первый", OtherFunc.GetAnonsList(Announcements(), Monday))}
         Dim path As String = IO.Path.GetTempFileName()
         Try
-            OtherFunc.SaveChenel(path, week)
+            OtherFunc.SaveChenel(path, Week())
             Dim opened As AllTVinWeek = OtherFunc.OpenChenel(path)
             Assert.Equal(Monday, opened.PonedelnicDay)
             Dim day As List(Of AllTVinWeek.FindProgrammListType) = opened.FindByDate(Monday.AddDays(2), "Первый", 0, False)

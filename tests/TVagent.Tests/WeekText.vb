@@ -24,4 +24,15 @@ Friend Module WeekText
     Public Function Announcements() As String
         Return Build("06:00 Новости", "Главное за сутки", "20:00 Фильм", "Премьера недели")
     End Function
+
+    ''' <summary>
+    ''' A week as LoadChenelWindow builds it: channel "Первый" and its announcement list, both parsed.
+    ''' </summary>
+    Public Function Week() As AllTVinWeek
+        Dim w As New AllTVinWeek
+        w.PonedelnicDay = Monday
+        w.AllChenel = New List(Of AllTVinWeek.OneChenel) From {New AllTVinWeek.OneChenel("Первый", OtherFunc.GetProgrammList(Programmes(), Monday))}
+        w.AllAnons = New List(Of AllTVinWeek.OneChenelAnons) From {New AllTVinWeek.OneChenelAnons("Анонсы Первый", OtherFunc.GetAnonsList(Announcements(), Monday))}
+        Return w
+    End Function
 End Module

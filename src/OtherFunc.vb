@@ -333,7 +333,7 @@ Public Class OtherFunc
       If oldvalues.Count <> 0 Then
         vv.Time = oldvalues(oldvalues.Count - 1)
         vv.Data = startdata.AddDays(i)
-        vv.Text = oldtext
+        vv.Text = oldtext.Replace(oldvalues(oldvalues.Count - 1) + " ", "")
         ssb.Add(vv)
       End If
       i = i + 1

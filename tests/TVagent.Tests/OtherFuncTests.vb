@@ -46,6 +46,7 @@ Public Class OtherFuncTests
         Assert.Contains("Главное за сутки", list(2).Text)
         Assert.DoesNotContain("Премьера", list(2).Text)
         Assert.Contains("Премьера недели", list(3).Text)
+        Assert.DoesNotContain("20:00", list(3).Text)
     End Sub
 
     <Fact>

@@ -97,10 +97,19 @@ Public Class PrintWindow
         ' removed first.
         If File.Exists(tempprint) Then File.Delete(tempprint) '3.1.6.0
         xpsdoc = New XpsDocument(tempprint, FileAccess.ReadWrite) '3.1.6.0
-        Dim thrd As New ThreadD(AddressOf CreateXPS) '3.1.6.0
-        ' CreateXPS runs on a thread-pool thread. The callback fires when it ends, even when it
-        ' throws, so the spinner is always hidden.
-        thrd.BeginInvoke(AddressOf CallBakCreateXPS, Nothing) '3.1.6.0
+        ' CreateXPS builds WPF content, so it runs on a thread of its own in the STA. The callback
+        ' fires when it ends; a failure is shown first, and the spinner is always hidden.
+        Dim thrd As New System.Threading.Thread(Sub()
+                                                    Try
+                                                        CreateXPS()
+                                                    Catch ex As Exception
+                                                        MsgBox(ex.Message, MsgBoxStyle.Critical)
+                                                    End Try
+                                                    CallBakCreateXPS()
+                                                End Sub)
+        thrd.SetApartmentState(System.Threading.ApartmentState.STA)
+        thrd.IsBackground = True
+        thrd.Start()
     End Sub '3.1.6.0
     Private Delegate Sub ThreadD() '3.1.6.0
 

@@ -93,8 +93,10 @@ Public Class PrintWindow
         rot.BeginAnimation(RotateTransform.AngleProperty, rotate) '3.1.6.0
         CreateXPSProgress.RenderTransform = rot '3.1.6.0
         CreateXPSProgressFon.Visibility = Visibility.Visible '3.1.6.0
-        ' Every refresh writes a new package to the same temp path, so the previous file is
-        ' removed first.
+        ' Every refresh writes a new package to the same temp path, so the previous package is
+        ' taken from the viewer and closed, and its file removed, first.
+        PreviuDocument.Document = Nothing
+        If xpsdoc IsNot Nothing Then xpsdoc.Close()
         If File.Exists(tempprint) Then File.Delete(tempprint) '3.1.6.0
         xpsdoc = New XpsDocument(tempprint, FileAccess.ReadWrite) '3.1.6.0
         ' CreateXPS builds WPF content, so it runs on a thread of its own in the STA. The callback
@@ -180,10 +182,16 @@ Public Class PrintWindow
         ' dispatcher.
         Me.Dispatcher.BeginInvoke(New ThreadD(AddressOf setdoc), Windows.Threading.DispatcherPriority.Normal) '3.1.6.0
     End Sub '3.1.6.0
+    ''' <summary>
+    ''' The viewer reads the pages from the package as it shows them, so the package stays open
+    ''' until the next refresh or until the window closes.
+    ''' </summary>
     Private Sub SetDoc() '3.1.6.0
         PreviuDocument.Document = xpsdoc.GetFixedDocumentSequence() '3.1.6.0
-        xpsdoc.Close() '3.1.6.1
     End Sub '3.1.6.0
+    Private Sub Window_Closed(sender As Object, e As EventArgs) Handles Me.Closed
+        If xpsdoc IsNot Nothing Then xpsdoc.Close() '3.1.6.1
+    End Sub
     Private Sub CallBakCreateXPS() '3.1.6.0
         Me.Dispatcher.BeginInvoke(New ThreadD(AddressOf finishcreatexps), Windows.Threading.DispatcherPriority.Normal) '3.1.6.0
     End Sub '3.1.6.0

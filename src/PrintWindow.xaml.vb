@@ -93,6 +93,9 @@ Public Class PrintWindow
         rot.BeginAnimation(RotateTransform.AngleProperty, rotate) '3.1.6.0
         CreateXPSProgress.RenderTransform = rot '3.1.6.0
         CreateXPSProgressFon.Visibility = Visibility.Visible '3.1.6.0
+        ' Kept disabled while the worker reads the lists, the week and the package, so no new
+        ' selection replaces them under it; FinishCreateXPS enables it again.
+        IsEnabled = False
         ' Every refresh writes a new package to the same temp path, so the previous package is
         ' taken from the viewer and closed, and its file removed, first.
         PreviuDocument.Document = Nothing
@@ -197,6 +200,7 @@ Public Class PrintWindow
     End Sub '3.1.6.0
     Private Sub FinishCreateXPS() '3.1.6.0
         CreateXPSProgressFon.Visibility = Visibility.Hidden '3.1.6.0
+        IsEnabled = True
         ' A fresh RotateTransform has no animation and an angle of 0, so the hidden spinner stops.
         CreateXPSProgress.RenderTransform = New RotateTransform() '3.1.6.0
     End Sub '3.1.6.0

@@ -158,7 +158,7 @@ Public Class OtherFunc
         End If
       Next
 
-      If sb(0).Time = sb(sb.Count - 1).Time Then
+      If sb.Count > 0 AndAlso sb(0).Time = sb(sb.Count - 1).Time Then
         sb.RemoveAt(sb.Count - 1)
       End If
 
@@ -185,7 +185,7 @@ Public Class OtherFunc
       Next
 
 
-      son = ProgrammListSort(son)
+      If son.Count > 0 Then son = ProgrammListSort(son)
 
       For i2 As Integer = 0 To son.Count - 1
         Dim pr As New AllTVinWeek.OneProgramm

@@ -35,6 +35,8 @@ Public Class OtherFuncTests
         Assert.Equal(WeekText.Monday.AddDays(1), list(5).FData)
         Assert.Equal(WeekText.Monday.AddDays(6), list(30).Data)
         Assert.Equal(WeekText.Monday.AddDays(7), list(34).FData)
+        ' Without the Wednesday marker, Tuesday and Wednesday hold no programmes and the rest still parse.
+        Assert.Equal(25, OtherFunc.GetProgrammList(Programmes().Replace("Среда", ""), Monday).Count)
     End Sub
 
     <Fact>

@@ -436,9 +436,10 @@ Public Class OtherFunc
       If reading.Length = findtext.Length Then
         If reading = findtext Then
           result.Add(New StartStopIndexType(i + 1 - findtext.Length, i + 1))
-
+          reading = ""
+        Else
+          reading = reading.Remove(0, 1)
         End If
-        reading = reading.Remove(0, 1)
       End If
     Next
     Return result

@@ -57,5 +57,7 @@ Public Class OtherFuncTests
         Assert.Equal({0, 10}, found.Select(Function(s) s.StartIndex).ToArray())
         Assert.Equal({7, 17}, found.Select(Function(s) s.StopIndex).ToArray())
         Assert.Empty(OtherFunc.GetStartStopIndexCollection("фильм", "новости"))
+        ' Occurrences do not overlap: the next one starts after the end of the last.
+        Assert.Equal({0, 2}, OtherFunc.GetStartStopIndexCollection("аааа", "аа").Select(Function(s) s.StartIndex).ToArray())
     End Sub
 End Class

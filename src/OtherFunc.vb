@@ -388,7 +388,8 @@ Public Class OtherFunc
     Dim rms As System.Text.RegularExpressions.MatchCollection = findregex.Matches(s)
     Dim sisi As New List(Of StartStopIndexType)
     For Each em As Object In rms
-      sisi.AddRange(GetStartStopIndexCollection(s.ToLower, em.Groups("match").Value.ToLower))
+      ' Each match marks its own place once, so the ranges come in order and never repeat.
+      If em.Groups("match").Length > 0 Then sisi.Add(New StartStopIndexType(em.Groups("match").Index, em.Groups("match").Index + em.Groups("match").Length))
     Next
 
     Dim startwrite As Integer = 0

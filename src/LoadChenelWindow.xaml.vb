@@ -64,7 +64,8 @@ Class LoadChenelWindow
     End Sub
     ''' <summary>
     ''' Worker thread: touches no controls. Fewer than two weeks makes nedeli(1) throw, so the
-    ''' error message is shown instead.
+    ''' error message is shown instead. Any failure empties the week list, so no week is shown
+    ''' without its channel list.
     ''' </summary>
     Private Sub LoadNedeli()
         Try
@@ -74,7 +75,7 @@ Class LoadChenelWindow
             tempupdinfo = OtherFunc.GetUpdate
         Catch ex As Exception
             MsgBox("Во время запроса произошла ошибка! Проверьте наличие подключения к сети Интернет!", MsgBoxStyle.Critical)
-
+            nedeli.Clear()
         End Try
     End Sub
     ''' <summary>

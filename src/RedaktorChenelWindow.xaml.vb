@@ -149,11 +149,9 @@ Public Class RedaktorChenelWindow
             For Each onechenels In NewOneChenelList
                 My.Application.CurWeek.AllChenel.Remove(onechenels)
             Next
-            ' The file and the AutoKillNedeli choice are written only when at least one entry was
-            ' removed.
+            ' The file is written only when at least one entry was removed.
             If ((NewOneChenelAnonsList.Count > 0) Or (NewOneChenelList.Count > 0)) Then
                 SaveChenel(IO.Path.Combine(My.Application.SavePath, nedeli.Item(NedeliListBox.SelectedIndex)), My.Application.CurWeek)
-                SaveSetting("TV agent", "Setting", "AutoKillNedeli", AutoKillNedeli.IsChecked)
             End If
 
         Else
@@ -162,8 +160,9 @@ Public Class RedaktorChenelWindow
                 IO.File.Delete(nedeli.Item(NedeliListBox.SelectedIndex))
             End If
         End If
-        ' The dialog reports True on every path, including when nothing changed or deletion was
-        ' declined.
+        ' The AutoKillNedeli choice is kept on every path. The dialog reports True on every path,
+        ' including when nothing changed or deletion was declined.
+        SaveSetting("TV agent", "Setting", "AutoKillNedeli", AutoKillNedeli.IsChecked)
         DialogResult = True
         Close()
     End Sub

@@ -363,7 +363,7 @@ Public Class OtherFunc
 
       xmldoc.Load(httpResponse.GetResponseStream)
 
-      ut.isupdate = If(xmldoc.Item("TVagent").Item("ver").InnerText > System.Windows.Forms.Application.ProductVersion, True, False)
+      ut.isupdate = If(New Version(xmldoc.Item("TVagent").Item("ver").InnerText) > New Version(System.Windows.Forms.Application.ProductVersion), True, False)
       ut.path = xmldoc.Item("TVagent").Item("link").InnerText
     Catch ex As Exception
     End Try

@@ -1,8 +1,8 @@
 Imports System.Windows
 Imports System.Windows.Data
 ''' <summary>
-''' Returns a Visibility when the parameter is "vis", and the negated Boolean for any other
-''' parameter.
+''' Returns a Visibility when the parameter is "vis" (and back, True for Visible), and the
+''' negated Boolean for any other parameter.
 ''' </summary>
 Public Class NotConverter
     Implements IValueConverter
@@ -21,7 +21,7 @@ Public Class NotConverter
     Public Function ConvertBack(ByVal value As Object, ByVal targetType As System.Type, ByVal parameter As Object, ByVal culture As System.Globalization.CultureInfo) As Object Implements System.Windows.Data.IValueConverter.ConvertBack
         If parameter = "vis" Then
 
-            If CByte(value) = 0 Then Return Visibility.Collapsed Else Return Visibility.Visible
+            Return CType(value, Visibility) = Visibility.Visible
 
         End If
 

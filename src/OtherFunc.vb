@@ -52,6 +52,7 @@ Public Class OtherFunc
     Dim httpResponse As HttpWebResponse = httpRequest.GetResponse()
     Dim sR As New StreamReader(httpResponse.GetResponseStream, System.Text.Encoding.Default)
     Dim str As String = sR.ReadToEnd()
+    httpResponse.Close()
     Dim linestr() As String = str.Split(New Char() {Chr(13)})
 
     For Each s As String In linestr
@@ -85,6 +86,7 @@ Public Class OtherFunc
     Dim httpResponse As HttpWebResponse = httpRequest.GetResponse()
     Dim sR As New StreamReader(httpResponse.GetResponseStream, System.Text.Encoding.Default)
     Dim str As String = sR.ReadToEnd()
+    httpResponse.Close()
     Dim linestr() As String = str.Split(New Char() {":"c})
     Dim cl As ChenelListType
     For i As Integer = 0 To UBound(linestr) Step 2
@@ -112,7 +114,9 @@ Public Class OtherFunc
 
     Dim httpResponse As HttpWebResponse = httpRequest.GetResponse()
     Dim sR As New StreamReader(httpResponse.GetResponseStream, System.Text.Encoding.Default)
-    Return sR.ReadToEnd()
+    Dim str As String = sR.ReadToEnd()
+    httpResponse.Close()
+    Return str
   End Function
 
   Shared Function GetProgrammList(cheneltext As String, startdata As Date) As List(Of AllTVinWeek.OneProgramm)
@@ -362,6 +366,7 @@ Public Class OtherFunc
       Dim httpResponse As HttpWebResponse = httpRequest.GetResponse()
 
       xmldoc.Load(httpResponse.GetResponseStream)
+      httpResponse.Close()
 
       ut.isupdate = If(New Version(xmldoc.Item("TVagent").Item("ver").InnerText) > New Version(System.Windows.Forms.Application.ProductVersion), True, False)
       ut.path = xmldoc.Item("TVagent").Item("link").InnerText

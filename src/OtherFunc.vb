@@ -26,10 +26,10 @@ Public Class OtherFunc
   ''' <param name="Path">путь в расположению файла</param>
   Public Shared Function OpenChenel(Path As String) As AllTVinWeek
     Dim XmlSer As New XmlSerializer(GetType(AllTVinWeek))
-    Dim myStreamWriter As IO.StreamReader = New IO.StreamReader(Path)
     Dim ob As New AllTVinWeek
-    ob = CType(XmlSer.Deserialize(myStreamWriter), AllTVinWeek)
-    myStreamWriter.Close()
+    Using myStreamWriter As IO.StreamReader = New IO.StreamReader(Path)
+      ob = CType(XmlSer.Deserialize(myStreamWriter), AllTVinWeek)
+    End Using
     Return ob
   End Function
 

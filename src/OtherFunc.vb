@@ -236,7 +236,7 @@ Public Class OtherFunc
     Dim lestime As String = l(0).Time
     Dim sl As New List(Of String)
     For i As Integer = 0 To l.Count - 1
-      sl.Add(l(i).Time)
+      If Not sl.Contains(l(i).Time) Then sl.Add(l(i).Time)
     Next
     sl.Sort()
     Dim p As New AllTVinWeek.OneProgramm

@@ -54,9 +54,9 @@ Public Class PrintWindow
             CheckBox.Content = namechenel '3.1.6.1
             ChenelListBox.Items.Add(CheckBox) '3.1.6.1
         Next namechenel '3.1.6.1
-        ' Checks the first channel so the first preview is not empty. This requires the week to
-        ' hold at least one channel.
-        CType(ChenelListBox.Items(0), CheckBox).IsChecked = True '3.1.6.1
+        ' Checks the first channel so the first preview is not empty. A week of announcement
+        ' lists alone has no channel to check.
+        If ChenelListBox.Items.Count > 0 Then CType(ChenelListBox.Items(0), CheckBox).IsChecked = True '3.1.6.1
         LoadPreviev() '3.1.6.1
     End Sub '3.1.6.1
     Private Sub LoadPreviev() '3.1.6.0

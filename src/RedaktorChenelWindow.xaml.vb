@@ -122,7 +122,7 @@ Public Class RedaktorChenelWindow
 
     Private Sub KillSaveBtn_Click(sender As System.Object, e As System.Windows.RoutedEventArgs)
         ' Counts hidden items; if every item is hidden, the whole week is deleted: at once with
-        ' AutoKillNedeli checked, else after the user agrees.
+        ' AutoKillNedeli checked, else after the user agrees. With no week there is nothing to delete.
         Dim itemcoll As Integer = 0
         For itemindex As Integer = 0 To SelectChenelList.Items.Count - 1
             If (DirectCast((SelectChenelList.Items.Item(itemindex)), ListBoxItem).Visibility = Windows.Visibility.Collapsed) Then itemcoll = itemcoll + 1
@@ -155,7 +155,7 @@ Public Class RedaktorChenelWindow
             End If
 
         Else
-            If (AutoKillNedeli.IsChecked OrElse MsgBox("Вы удалили все телеканалы из списка. Вы уверены, что хотите удалить неделю целиком?", MsgBoxStyle.YesNo + MsgBoxStyle.Question, "Внимание!") = MsgBoxResult.Yes) Then
+            If (NedeliListBox.SelectedIndex > -1 AndAlso (AutoKillNedeli.IsChecked OrElse MsgBox("Вы удалили все телеканалы из списка. Вы уверены, что хотите удалить неделю целиком?", MsgBoxStyle.YesNo + MsgBoxStyle.Question, "Внимание!") = MsgBoxResult.Yes)) Then
                 My.Application.CurWeek = Nothing
                 IO.File.Delete(nedeli.Item(NedeliListBox.SelectedIndex))
             End If

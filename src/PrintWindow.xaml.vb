@@ -181,7 +181,7 @@ Public Class PrintWindow
         xpsdocwr.Write(DirectCast(flowdoc, IDocumentPaginatorSource).DocumentPaginator)
         ' The viewer belongs to the UI thread, so the finished sequence is handed to the
         ' dispatcher.
-        Me.Dispatcher.BeginInvoke(New ThreadD(AddressOf setdoc), Windows.Threading.DispatcherPriority.Normal)
+        Me.Dispatcher.BeginInvoke(New ThreadD(AddressOf SetDoc), Windows.Threading.DispatcherPriority.Normal)
     End Sub
     ''' <summary>
     ''' The viewer reads the pages from the package as it shows them, so the package stays open
@@ -194,7 +194,7 @@ Public Class PrintWindow
         If xpsdoc IsNot Nothing Then xpsdoc.Close()
     End Sub
     Private Sub CallBakCreateXPS()
-        Me.Dispatcher.BeginInvoke(New ThreadD(AddressOf finishcreatexps), Windows.Threading.DispatcherPriority.Normal)
+        Me.Dispatcher.BeginInvoke(New ThreadD(AddressOf FinishCreateXPS), Windows.Threading.DispatcherPriority.Normal)
     End Sub
     Private Sub FinishCreateXPS()
         CreateXPSProgressFon.Visibility = Visibility.Hidden

@@ -18,7 +18,6 @@ Public Class PrintWindow
     Dim listdney As New List(Of Integer)
     Dim curweek As AllTVinWeek
     Private Sub Window_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
-        Dim fd As New FlowDocument
         loadnedeli()
     End Sub
     Private Sub loadnedeli()
@@ -42,7 +41,6 @@ Public Class PrintWindow
     End Sub
     Private Sub NedeliList_SelectionChanged()
         curweek = OtherFunc.OpenChenel(nedeli.Item(NedeliList.SelectedIndex))
-        Dim ChenelList As OtherFunc.ChenelListType = Nothing
         CurentChenelList.Clear()
         For Each chen As AllTVinWeek.OneChenel In curweek.AllChenel
             CurentChenelList.Add(chen.Name)

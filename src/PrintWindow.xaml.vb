@@ -58,17 +58,17 @@ Public Class PrintWindow
     End Sub
     Private Sub LoadPreviev()
         SetChenelList.IsOpen = False
-        SetNedeliList.IsOpen = False
+        SetDaysList.IsOpen = False
         curentnedelia = nedeli.Item(NedeliList.SelectedIndex)
 
         listdney.Clear()
-        For chen As Integer = 0 To NedeliListBox.Items.Count - 1
-            If CType(NedeliListBox.Items(chen), CheckBox).IsChecked Then
+        For day As Integer = 0 To DaysListBox.Items.Count - 1
+            If CType(DaysListBox.Items(day), CheckBox).IsChecked Then
                 ' Stores 1 for Monday through 7 for Sunday. CreateXPS adds dayofweek - 1 days to
                 ' PonedelnicDay to get the date.
-                listdney.Add(chen + 1)
+                listdney.Add(day + 1)
             End If
-        Next chen
+        Next day
 
         listCanalov.Clear()
         For chen As Integer = 0 To ChenelListBox.Items.Count - 1
@@ -203,8 +203,8 @@ Public Class PrintWindow
     Private Sub ChenelListSort_MouseUp(sender As Object, e As Input.MouseButtonEventArgs)
         SetChenelList.IsOpen = True
     End Sub
-    Private Sub NedeliListSort_MouseUp(sender As Object, e As Input.MouseButtonEventArgs)
-        SetNedeliList.IsOpen = True
+    Private Sub DaysListSort_MouseUp(sender As Object, e As Input.MouseButtonEventArgs)
+        SetDaysList.IsOpen = True
     End Sub
     Private Sub SelectAllChenel_Click(sender As Object, e As RoutedEventArgs)
         For i As Integer = 0 To ChenelListBox.Items.Count - 1

@@ -399,14 +399,14 @@ Public Class OtherFunc
 
     Dim startwrite As Integer = 0
     For i As Integer = 0 To sisi.Count - 1
-      Dim StopIndex As Integer = sisi(i).StartIndex
-      Dim StartIndex As Integer = sisi(i).StopIndex
-      ssb.Add(s.Substring(startwrite, StopIndex - startwrite))
+      Dim StartIndex As Integer = sisi(i).StartIndex
+      Dim StopIndex As Integer = sisi(i).StopIndex
+      ssb.Add(s.Substring(startwrite, StartIndex - startwrite))
       Dim r As New System.Windows.Documents.Run
       r.Background = bac
-      r.Text = s.Substring(StopIndex, StartIndex - StopIndex)
+      r.Text = s.Substring(StartIndex, StopIndex - StartIndex)
       ssb.Add(r)
-      startwrite = StartIndex
+      startwrite = StopIndex
     Next
     ssb.Add(s.Substring(startwrite, s.Length - startwrite))
     Return ssb
@@ -422,14 +422,14 @@ Public Class OtherFunc
     Dim sisi As List(Of StartStopIndexType) = GetStartStopIndexCollection(s.ToLower, findtxt.ToLower)
     Dim startwrite As Integer = 0
     For i As Integer = 0 To sisi.Count - 1
-      Dim StopIndex As Integer = sisi(i).StartIndex
-      Dim StartIndex As Integer = sisi(i).StopIndex
-      ssb.Add(s.Substring(startwrite, StopIndex - startwrite))
+      Dim StartIndex As Integer = sisi(i).StartIndex
+      Dim StopIndex As Integer = sisi(i).StopIndex
+      ssb.Add(s.Substring(startwrite, StartIndex - startwrite))
       Dim r As New System.Windows.Documents.Run
       r.Background = bac
-      r.Text = s.Substring(StopIndex, StartIndex - StopIndex)
+      r.Text = s.Substring(StartIndex, StopIndex - StartIndex)
       ssb.Add(r)
-      startwrite = StartIndex
+      startwrite = StopIndex
     Next
     ssb.Add(s.Substring(startwrite, s.Length - startwrite))
     Return ssb

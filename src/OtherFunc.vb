@@ -26,9 +26,9 @@ Public Class OtherFunc
   ''' <param name="Path">путь в расположению файла</param>
   Public Shared Function OpenChenel(Path As String) As AllTVinWeek
     Dim XmlSer As New XmlSerializer(GetType(AllTVinWeek))
-    Dim ob As New AllTVinWeek
-    Using myStreamWriter As IO.StreamReader = New IO.StreamReader(Path)
-      ob = CType(XmlSer.Deserialize(myStreamWriter), AllTVinWeek)
+    Dim ob As AllTVinWeek
+    Using myStreamReader As IO.StreamReader = New IO.StreamReader(Path)
+      ob = CType(XmlSer.Deserialize(myStreamReader), AllTVinWeek)
     End Using
     Return ob
   End Function

@@ -368,7 +368,7 @@ Public Class OtherFunc
       xmldoc.Load(httpResponse.GetResponseStream)
       httpResponse.Close()
 
-      ut.isupdate = If(New Version(xmldoc.Item("TVagent").Item("ver").InnerText) > New Version(System.Windows.Forms.Application.ProductVersion), True, False)
+      ut.isupdate = New Version(xmldoc.Item("TVagent").Item("ver").InnerText) > New Version(System.Windows.Forms.Application.ProductVersion)
       ut.path = xmldoc.Item("TVagent").Item("link").InnerText
     Catch ex As Exception
     End Try

@@ -1,6 +1,6 @@
 Public Class SdvigProperty
 
-    Private Sub PropertyWindow1_Closing(sender As System.Object, e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
+    Private Sub SdvigProperty_Closing(sender As System.Object, e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
         SaveSetting("TV agent", "Setting", "NoNew", "True")
         SaveSetting("TV agent", "Setting", "TimeZoneList", TimeZoneList.SelectedIndex.ToString)
         SaveSetting("TV agent", "Setting", "SdvigValue", UpDownRuchSdvig.CurentValue)

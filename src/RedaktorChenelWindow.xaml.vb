@@ -25,10 +25,10 @@ Public Class RedaktorChenelWindow
         For Each newStringNedeli As String In IO.Directory.GetFiles(My.Application.SavePath)
             nedeli.Add(newStringNedeli)
         Next
-        For sayX As Integer = 0 To nedeli.Count - 1
+        For i As Integer = 0 To nedeli.Count - 1
             ' Each file name must parse with DateValue; the label spans that date plus six days,
             ' so one file covers seven days.
-            NedeliListBox.Items.Add("с " & IO.Path.GetFileNameWithoutExtension(nedeli(sayX)) & " по " & DateAdd(DateInterval.Day, 6, DateValue(IO.Path.GetFileNameWithoutExtension(nedeli(sayX)))))
+            NedeliListBox.Items.Add("с " & IO.Path.GetFileNameWithoutExtension(nedeli(i)) & " по " & DateAdd(DateInterval.Day, 6, DateValue(IO.Path.GetFileNameWithoutExtension(nedeli(i)))))
         Next
         If (NedeliListBox.Items.Count > 0) Then
             NedeliListBox.SelectedIndex = 0

@@ -1,11 +1,12 @@
 Imports System.Windows.Threading
 Public Class RedaktorChenelWindow
 
-    Dim nedeli As New List(Of String)
     ''' <summary>
     ''' Full file paths from SavePath, in the same order as the NedeliListBox items, so a selected
     ''' index serves both.
     ''' </summary>
+    Dim nedeli As New List(Of String)
+
     Private Sub Window_Loaded(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles MyBase.Loaded
         LoadNedeli()
         AutoKillNedeli.IsChecked = GetSetting("TV agent", "Setting", "AutoKillNedeli", "False")

@@ -101,7 +101,7 @@ Public Class AllTVinWeek
     ''' Needs both the date and the time string to match exactly. Returns "" when nothing matches,
     ''' and if several entries match, the last one wins.
     ''' </summary>
-    Private Function IsAnosInProgramm(ByVal chenelname As String, ByVal data As Date, ByVal time As String) As String
+    Private Function GetAnonsInProgramm(ByVal chenelname As String, ByVal data As Date, ByVal time As String) As String
         Dim txt As String = ""
         For Each an In AllAnons
             If an.Name = "Анонсы " & chenelname Then
@@ -143,7 +143,7 @@ Public Class AllTVinWeek
             If (fact And fp.Data.Date = data.Date) Or (Not fact And pr.Data = data) Then
                 fp.Text = pr.Text
                 fp.ChenelName = chenelname
-                fp.IsAnos = IsAnosInProgramm(chenelname, pr.Data, pr.Time)
+                fp.AnonsText = GetAnonsInProgramm(chenelname, pr.Data, pr.Time)
                 ssb.Add(fp)
             End If
         Next
@@ -163,7 +163,7 @@ Public Class AllTVinWeek
         Public Data As Date
         Public Text As String
         Public ChenelName As String
-        Public IsAnos As String
+        Public AnonsText As String
     End Structure
 
 #Region "Get,set"

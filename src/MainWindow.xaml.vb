@@ -121,7 +121,7 @@ Class MainWindow
         Dim sdvig As Integer = If(GetSetting("TV agent", "Sdvig", chenel, "not") = "not", GetSetting("TV agent", "Setting", "Sdvig", "0"), GetSetting("TV agent", "Sdvig", chenel))
         ProgrammList.Items.Add(New ProgrammListItem(day, "", chenel & ", " & DaysList.SelectedItem, "", ProgrammListItem.ItemStyle.Title))
         For Each prog As AllTVinWeek.FindProgrammListType In My.Application.CurWeek.FindByDate(day, chenel, sdvig, My.Application.CurAppProp.FactRejim)
-            Dim item As New ProgrammListItem(prog.Data, prog.Text, prog.ChenelName, prog.IsAnos, ProgrammListItem.ItemStyle.Program)
+            Dim item As New ProgrammListItem(prog.Data, prog.Text, prog.ChenelName, prog.AnonsText, ProgrammListItem.ItemStyle.Program)
             AddHandler item.ClickAnons, AddressOf ProgrammItem_ClickAnons
             ProgrammList.Items.Add(item)
         Next

@@ -27,11 +27,11 @@ Public Class ProgrammListItem
 #End Region
 
     'Конструктор
-    Public Sub New(ByVal timandd As Date, ByVal txt As String, ByVal tit As String, ByVal isan As String, ByVal styl As ItemStyle)
+    Public Sub New(ByVal timandd As Date, ByVal txt As String, ByVal tit As String, ByVal anons As String, ByVal styl As ItemStyle)
         ' Title shows only tit, centred. Every other style uses two columns: time at auto width
         ' and text at star width.
         Me.Margin = New Windows.Thickness(5, 5, 5, 5)
-        anonstext = isan
+        anonstext = anons
         ' The short time is kept for every style, including Title, where no time is displayed.
         TimeString = timandd.ToShortTimeString
         Select Case styl
@@ -63,9 +63,9 @@ Public Class ProgrammListItem
                 Dim ft As New Windows.Documents.Bold
                 ft.Inlines.Add(timandd.ToShortTimeString)
                 timTextBlock.Inlines.Add(ft)
-                ' An empty isan means there is no announcement. Otherwise a clickable icon is
+                ' An empty anons means there is no announcement. Otherwise a clickable icon is
                 ' stacked under the time and raises ClickAnons with this text.
-                If isan <> "" Then
+                If anons <> "" Then
                     Dim sp As New Windows.Controls.StackPanel
 
                     Dim img As New Windows.Controls.Image

@@ -11,8 +11,8 @@ Public Class OtherFuncTests
             Dim day As List(Of AllTVinWeek.FindProgrammListType) = opened.FindByDate(Monday.AddDays(2), "Первый", 0, False)
             Assert.Equal({"06:00", "10:00", "12:00", "20:00", "01:30"}, day.Select(Function(p) p.Data.ToString("HH:mm")).ToArray())
             Assert.Equal("Новости", day(0).Text.Trim())
-            Assert.Contains("Главное за сутки", day(0).IsAnos)
-            Assert.Equal("", day(1).IsAnos)
+            Assert.Contains("Главное за сутки", day(0).AnonsText)
+            Assert.Equal("", day(1).AnonsText)
         Finally
             IO.File.Delete(path)
         End Try

@@ -53,10 +53,10 @@ Public Class OtherFunc
     Dim sR As New StreamReader(httpResponse.GetResponseStream, System.Text.Encoding.Default)
     Dim str As String = sR.ReadToEnd()
     httpResponse.Close()
-    Dim linestr() As String = str.Split(New Char() {Chr(13)})
+    Dim linestr() As String = str.Split(New Char() {ControlChars.Cr})
 
     For Each s As String In linestr
-      ssb.Add(s.Replace(Chr(10), ""))
+      ssb.Add(s.Replace(ControlChars.Lf, ""))
     Next
     Return ssb
   End Function
@@ -145,7 +145,7 @@ Public Class OtherFunc
         End If
       Next
       Dim sb As New List(Of AllTVinWeek.OneProgramm)
-      For Each ln As String In str.Split(New Char() {Chr(13)})
+      For Each ln As String In str.Split(New Char() {ControlChars.Cr})
         If ln <> "" Then
           Dim regs As New System.Text.RegularExpressions.Regex("(?<match>(\d{2}\:\d{2}.*\d{2}\:\d{2}|\d{2}\:\d{2}))", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
 
@@ -225,8 +225,8 @@ Public Class OtherFunc
       Case 7 : regt = "(@воскресенье|@Воскресенье|@ВОСКРЕСЕНЬЕ)[^\d]*(?<match>.*)"
     End Select
     Dim reg As New System.Text.RegularExpressions.Regex(regt, RegexOptions.IgnoreCase Or RegexOptions.Singleline)
-    Dim result As Match = reg.Match(progtext.Replace(Chr(10), "@"))
-    Dim rets As String = result.Groups("match").Value.Replace("@", Chr(10))
+    Dim result As Match = reg.Match(progtext.Replace(ControlChars.Lf, "@"))
+    Dim rets As String = result.Groups("match").Value.Replace("@", ControlChars.Lf)
     Return rets
   End Function
 
@@ -307,7 +307,7 @@ Public Class OtherFunc
       Next
 
 
-      Dim sl As String() = str.Split(New Char() {Chr(13)})
+      Dim sl As String() = str.Split(New Char() {ControlChars.Cr})
       Dim oldtext As String = ""
 
       Dim oldvalues As New List(Of String)
@@ -331,7 +331,7 @@ Public Class OtherFunc
               oldvalues.Add(r1)
             End If
           End If
-          oldtext = oldtext + Chr(13) + ln
+          oldtext = oldtext + ControlChars.Cr + ln
         End If
       Next
       If oldvalues.Count <> 0 Then

@@ -135,8 +135,8 @@ Public Class PrintWindow
         Dim foundmassiv As New List(Of AllTVinWeek.FindProgrammListType)
         For Each dayofweek As Integer In listdney
             Dim paragraphday As New Paragraph
-            paragraphday.Background = New SolidColorBrush(Color.FromRgb(0, 0, 0))
-            paragraphday.Foreground = New SolidColorBrush(Color.FromRgb(255, 255, 255))
+            paragraphday.Background = New SolidColorBrush(Colors.Black)
+            paragraphday.Foreground = New SolidColorBrush(Colors.White)
             Dim daytext As New Bold
             paragraphday.TextAlignment = TextAlignment.Center
             paragraphday.Margin = New Thickness(4)

@@ -37,7 +37,7 @@ Public Class ProgrammListItem
         Select Case styl
             Case ItemStyle.Title
                 'Работаем с заголовком дня
-                txtTextBlock.Foreground = New Windows.Media.SolidColorBrush(Windows.Media.Color.FromRgb(255, 0, 0))
+                txtTextBlock.Foreground = New Windows.Media.SolidColorBrush(Windows.Media.Colors.Red)
                 txtTextBlock.HorizontalAlignment = Windows.HorizontalAlignment.Center
                 txtTextBlock.VerticalAlignment = Windows.VerticalAlignment.Center
                 ' The title is two points larger, 16 at the default size, and the FontSize setter
@@ -98,17 +98,17 @@ Public Class ProgrammListItem
                     ' Inlines(0) is the Run that Inlines.Add(txt) created just above, so this cast
                     ' holds only while that Add stays first.
                     CType(txtTextBlock.Inlines(0), Windows.Documents.Run).Text = txt.Substring(0, txt.Length - 3)
-                    tx.Foreground = New Windows.Media.SolidColorBrush(Windows.Media.Color.FromRgb(0, 255, 0))
+                    tx.Foreground = New Windows.Media.SolidColorBrush(Windows.Media.Colors.Lime)
                     tx.Text = "●"
                     txtTextBlock.Inlines.Add(tx)
                 ElseIf txt.EndsWith("(2)") Then
                     CType(txtTextBlock.Inlines(0), Windows.Documents.Run).Text = txt.Substring(0, txt.Length - 3)
-                    tx.Foreground = New Windows.Media.SolidColorBrush(Windows.Media.Color.FromRgb(255, 255, 0))
+                    tx.Foreground = New Windows.Media.SolidColorBrush(Windows.Media.Colors.Yellow)
                     tx.Text = "■"
                     txtTextBlock.Inlines.Add(tx)
                 ElseIf txt.EndsWith("(3)") Then
                     CType(txtTextBlock.Inlines(0), Windows.Documents.Run).Text = txt.Substring(0, txt.Length - 3)
-                    tx.Foreground = New Windows.Media.SolidColorBrush(Windows.Media.Color.FromRgb(255, 0, 0))
+                    tx.Foreground = New Windows.Media.SolidColorBrush(Windows.Media.Colors.Red)
                     tx.Text = "▲"
                     txtTextBlock.Inlines.Add(tx)
                 End If
@@ -117,7 +117,7 @@ Public Class ProgrammListItem
                 If styl = ItemStyle.ProgramAndTitle Then
                     Dim bol As New Windows.Documents.Bold
                     bol.Inlines.Add("   (" & tit & ")")
-                    bol.Foreground = New Windows.Media.SolidColorBrush(Windows.Media.Color.FromRgb(255, 0, 0))
+                    bol.Foreground = New Windows.Media.SolidColorBrush(Windows.Media.Colors.Red)
                     txtTextBlock.Inlines.Add(bol)
                 End If
 

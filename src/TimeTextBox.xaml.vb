@@ -8,7 +8,7 @@ Partial Public Class TimeTextBox
     ''' </summary>
     Public Event CurentValueChenge()
 
-    Private Sub T_MouseUp(ByVal sender As System.Object, ByVal e As System.Windows.Input.MouseButtonEventArgs)
+    Private Sub T_MouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Input.MouseButtonEventArgs)
         SelectAllTextBloc()
         Me.Focus()
     End Sub

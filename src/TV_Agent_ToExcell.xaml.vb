@@ -3,7 +3,7 @@ Class Application
     ''' Created along with the Application object, so the settings are read before any window opens.
     ''' </summary>
     Public CurAppProp As CurentApplicationProperty = New CurentApplicationProperty
-    Public Server As Object = "http://schedule-viewer.example"
+    Public Server As String = "http://schedule-viewer.example"
 
     ''' <summary>
     ''' The per-user AppData folder "TV Agent". It is created at startup when missing, so later file
